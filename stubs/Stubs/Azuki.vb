@@ -40,6 +40,7 @@ Namespace Sgry.Azuki.WinForms
             AcceptsTab = True
             WordWrap = False
             ScrollBars = ScrollBars.Both
+            HideSelection = False
         End Sub
 
         Public Property DrawingOption As Sgry.Azuki.DrawingOption

@@ -34,7 +34,7 @@ Public Class RScript
         End If
 
         Dim isVRP As Boolean = checkVRPLisense()
-        Dim rParams As New clsRScriptParameter(myinfoFullPath, isVRP)
+        Dim rParams As New clsRScriptParameter(m_vmsObj.getMyInfoFile, isVRP)
 
         InputTable = rParams.m_inputTable
         OutputTable = rParams.m_outputTable

@@ -160,7 +160,7 @@ eval(vap.expr)
     ''' <summary>
     ''' Reconnects the same way as non-interactive startup. It then removes the node's stored R data
     ''' only when the ifo file exists, at least one vdmNode&lt;iconkey&gt;.*.vdt sits in its
-    ''' directory, and the same-named .vdt exists. It returns False only when setup, connection or
+    ''' directory, and the first of them has its .rdata beside it. It returns False only when setup, connection or
     ''' reading vmsObj fails.
     ''' </summary>
     Public Overrides Function forgetResult(ByVal vmsObj As Object) As Boolean
@@ -194,8 +194,8 @@ eval(vap.expr)
         If vdts.Length < 1 Then
             Return True
         End If
-        Dim rdata As String = m_ru.getIfoPath()
-        ' ChangeExtension swaps whatever extension the ifo path has, so node.ifo becomes node.vdt.
+        Dim rdata As String = ChangeExtension(vdts(0), ".rdata")
+        ' ChangeExtension swaps the extension back, so vdmNode12.result.rdata becomes vdmNode12.result.vdt.
         Dim vdt As String = ChangeExtension(rdata, ".vdt")
         If File.Exists(rdata) AndAlso File.Exists(vdt) Then
             m_ru.removeRDataByVdt2(vdt)

@@ -33,6 +33,7 @@ Public Class clsPrintMsgRScriptForm
 
     Public Sub New(ByRef textbox As RichTextBox, ByVal maxPrint As Integer)
         m_textbox = textbox
+        m_maxprint = maxPrint
     End Sub
 
     Public Overrides Sub printMsg(ByVal msg As String)

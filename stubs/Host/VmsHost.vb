@@ -30,7 +30,7 @@ Public Class VmsHost
 
     ''' <summary>This program's own folder, where the build put RVAP and dataViewer\gv2client.exe.</summary>
     Public Function systemCmd() As String
-        Return Path.GetDirectoryName(GetType(VmsHost).Assembly.Location)
+        Return AppDomain.CurrentDomain.BaseDirectory
     End Function
 
     Public Function systemIcon() As String

@@ -65,12 +65,15 @@ Namespace Sgry.Azuki.WinForms
             End Set
         End Property
 
+        ''' <summary>The end is taken from the selected text, as Mono's SelectionLength miscounts line breaks.</summary>
         Public Sub GetSelection(ByRef begin As Integer, ByRef [end] As Integer)
             begin = SelectionStart
-            [end] = SelectionStart + SelectionLength
+            [end] = SelectionStart + SelectedText.Length
         End Sub
 
+        ''' <summary>Clears the selection first: after Text changes, Mono's Select fails to replace the old one.</summary>
         Public Sub SetSelection(ByVal anchor As Integer, ByVal caret As Integer)
+            [Select](0, 0)
             [Select](Math.Min(anchor, caret), Math.Abs(caret - anchor))
         End Sub
 

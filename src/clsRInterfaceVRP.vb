@@ -160,8 +160,8 @@ eval(vap.expr)
     ''' <summary>
     ''' Reconnects the same way as non-interactive startup. It then removes the node's stored R data
     ''' only when the ifo file exists, at least one vdmNode&lt;iconkey&gt;.*.vdt sits in its
-    ''' directory, and the first of them has its .rdata beside it. It returns False only when setup, connection or
-    ''' reading vmsObj fails.
+    ''' directory, and the first of them has its .rdata beside it. It returns False only when setup,
+    ''' connection or reading vmsObj fails.
     ''' </summary>
     Public Overrides Function forgetResult(ByVal vmsObj As Object) As Boolean
         If Not m_ru.setupRSrvCh() Then

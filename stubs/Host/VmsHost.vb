@@ -95,10 +95,12 @@ Public Class VmsHost
     End Function
 
     Public Sub doAddonChangeInput(ByVal iconKey As Short, ByVal n As Integer, ByVal names() As String)
+        Console.WriteLine("ノード{0}: 入力を {1} に変更", iconKey, String.Join(",", names))
     End Sub
 
     Public Sub doAddonChangeOutput(ByVal iconKey As Short, ByVal n As Integer, ByVal names() As String)
         m_outputNames = names
+        Console.WriteLine("ノード{0}: 出力を {1} に変更", iconKey, String.Join(",", names))
     End Sub
 
     Public Sub mnuIconIOMatching()

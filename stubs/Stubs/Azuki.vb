@@ -52,14 +52,7 @@ Namespace Sgry.Azuki.WinForms
         Public Property ViewWidth As Integer
         Public Property Highlighter As Sgry.Azuki.Highlighter.IHighlighter
 
-        Public Property FontInfo As Sgry.Azuki.FontInfo
-            Get
-                Dim info As New Sgry.Azuki.FontInfo
-                info.Name = Font.Name
-                info.Size = CInt(Font.Size)
-                info.Style = Font.Style
-                Return info
-            End Get
+        Public WriteOnly Property FontInfo As Sgry.Azuki.FontInfo
             Set(ByVal value As Sgry.Azuki.FontInfo)
                 Font = New Font(value.Name, value.Size, value.Style)
             End Set

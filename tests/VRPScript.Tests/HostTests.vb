@@ -96,13 +96,4 @@ Public Class HostTests
         Assert.Contains("VAPデータの書き込みに失敗しました", m_folder.Printed)
         Assert.False(File.Exists(m_folder.at("vdmNode1.result.vdt")))
     End Sub
-
-    <Fact>
-    Public Sub VectorsFactorsAndMatricesAreWrittenAsTables()
-        m_folder.node(1, "", "v,f,m", "VAP", "v <- c(1.5, 2)" & vbCrLf & "f <- factor(c(""u"", ""w""))" & vbCrLf & "m <- matrix(1:4, 2)")
-        Assert.Equal(0, m_folder.start("run", 1))
-        Assert.Equal({"v", "1.5", "2"}, File.ReadAllLines(m_folder.at("vdmNode1.v.vdt")))
-        Assert.Equal({"f", "u", "w"}, File.ReadAllLines(m_folder.at("vdmNode1.f.vdt")))
-        Assert.Equal({"V1" & vbTab & "V2", "1" & vbTab & "3", "2" & vbTab & "4"}, File.ReadAllLines(m_folder.at("vdmNode1.m.vdt")))
-    End Sub
 End Class

@@ -93,7 +93,7 @@ Namespace VRPCore
             p.StandardInput.WriteLine("cat(""" & EndMarker & "\n"", file=stderr())")
             p.StandardInput.Flush()
             res.Succeeded = readToMarker(p.StandardOutput, res.Result) And readToMarker(p.StandardError, res.Err)
-            If res.Err.Remove(ErrorMarker) Then res.Succeeded = False
+            If res.Err.RemoveAll(Function(line) line = ErrorMarker) > 0 Then res.Succeeded = False
             Return res
         End Function
 

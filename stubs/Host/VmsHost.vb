@@ -63,7 +63,7 @@ Public Class VmsHost
     End Function
 
     Public Function getOutputVdtFile(ByVal i As Integer) As String
-        Return Path.Combine(systemRoot(), "vdmNode" & getMyIconKey().ToString & "." & m_outputNames(i) & ".vdt")
+        Return VAPCommon.getOutputFilePath(Me, {m_outputNames(i)})(0)
     End Function
 
     Public Sub setIOInfo_v2(ByVal nInput As Integer, ByVal inputNames() As String, ByVal inputChangeable As Boolean, _

@@ -3,7 +3,6 @@ Imports System.Reflection
 ''' <summary>The editor's commands, each from one of its buttons, menu items or keys.</summary>
 Public Class EditorTests
     Private ReadOnly m_folder As New NodeFolder
-    Private ReadOnly m_merged As String() = {"id" & vbTab & "x" & vbTab & "y", "1" & vbTab & "10" & vbTab & "A", "2" & vbTab & "20" & vbTab & "B"}
 
     Private Declare Function dup Lib "libc" (ByVal fd As Integer) As Integer
     Private Declare Function dup2 Lib "libc" (ByVal fd As Integer, ByVal fd2 As Integer) As Integer
@@ -79,13 +78,13 @@ Public Class EditorTests
         m_folder.mergeNode("VAP")
         Using editor As New EditorSession(m_folder, True, "a.vdt", "b.vdt")
             editor.press(Keys.F5)
-            Assert.Equal(m_merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
+            Assert.Equal(NodeFolder.Merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
             Assert.Contains("ノード1: 結果あり", editor.HostPrinted)
 
             editor.Form.TextBoxScript.Text = "result <- nosuchfunction(a)"
             editor.clickMenu("ToolStripMenuItemRun")
             Assert.Contains("could not find function ""nosuchfunction""", editor.Messages)
-            Assert.Equal(m_merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
+            Assert.Equal(NodeFolder.Merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
         End Using
     End Sub
 
@@ -95,7 +94,7 @@ Public Class EditorTests
         m_folder.mergeNode("VAP")
         Using editor As New EditorSession(m_folder, False, "a.vdt", "b.vdt")
             editor.Form.ButtonRun.PerformClick()
-            Assert.Equal(m_merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
+            Assert.Equal(NodeFolder.Merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
         End Using
     End Sub
 
@@ -184,7 +183,7 @@ Public Class EditorTests
             Assert.Contains("ノード1: 結果を消去しました", editor.HostPrinted)
         End Using
 
-        File.WriteAllLines(m_folder.at("vdmNode1.result.vdt"), m_merged)
+        File.WriteAllLines(m_folder.at("vdmNode1.result.vdt"), NodeFolder.Merged)
         Using editor As New EditorSession(m_folder, True)
             editor.Form.ButtonCancel.PerformClick()
             Assert.DoesNotContain("結果を消去しました", editor.HostPrinted)

@@ -1,7 +1,6 @@
 ''' <summary>The host's calls on RScript, through the host stand-in as a user starts it.</summary>
 Public Class HostTests
     Private ReadOnly m_folder As New NodeFolder
-    Private ReadOnly m_merged As String() = {"id" & vbTab & "x" & vbTab & "y", "1" & vbTab & "10" & vbTab & "A", "2" & vbTab & "20" & vbTab & "B"}
 
     <Fact>
     Public Sub RegisterMovesAConvertedNodeFileAndReportsItsTables()
@@ -22,7 +21,7 @@ Public Class HostTests
     Public Sub RunMergesTwoInputsThroughTheRServer()
         m_folder.mergeNode("VAP")
         Assert.Equal(0, m_folder.start("run", 1, "a.vdt", "b.vdt"))
-        Assert.Equal(m_merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
+        Assert.Equal(NodeFolder.Merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
     End Sub
 
     <Fact>
@@ -30,7 +29,7 @@ Public Class HostTests
         m_folder.useRterm()
         m_folder.mergeNode("VAP")
         Assert.Equal(0, m_folder.start("run", 1, "a.vdt", "b.vdt"))
-        Assert.Equal(m_merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
+        Assert.Equal(NodeFolder.Merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
     End Sub
 
     <Fact>
@@ -40,7 +39,7 @@ Public Class HostTests
         Assert.True(File.Exists(m_folder.at("vdmNode1.result.rdata")))
         m_folder.node(2, "input", "picked", "VAP", "picked <- input[input$x > 10, ]")
         Assert.Equal(0, m_folder.start("run", 2, "vdmNode1.result.vdt"))
-        Assert.Equal({m_merged(0), m_merged(2)}, File.ReadAllLines(m_folder.at("vdmNode2.picked.vdt")))
+        Assert.Equal({NodeFolder.Merged(0), NodeFolder.Merged(2)}, File.ReadAllLines(m_folder.at("vdmNode2.picked.vdt")))
     End Sub
 
     <Fact>

@@ -6,6 +6,8 @@
 ''' </summary>
 Public Class NodeFolder
     Public ReadOnly Dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+    ''' <summary>The rows of a and b merged by id, as the merge node writes them.</summary>
+    Public Shared ReadOnly Merged As String() = {"id" & vbTab & "x" & vbTab & "y", "1" & vbTab & "10" & vbTab & "A", "2" & vbTab & "20" & vbTab & "B"}
     ''' <summary>What the host printed in the last start.</summary>
     Public Printed As String
 

@@ -57,7 +57,8 @@ Namespace VRPCore
 
         ''' <summary>
         ''' Starts R in the folder root, with an error handler that marks a failed command on stderr and
-        ''' keeps R alive, and with RVAP loaded from serverCmd.
+        ''' keeps R alive, with files read and written in code page 932 as R on Japanese Windows does, and
+        ''' with RVAP loaded from serverCmd.
         ''' </summary>
         Private Shared Function startServer(ByVal serverCmd As String, ByVal root As String) As Process
             Dim p As New Process
@@ -74,6 +75,7 @@ Namespace VRPCore
                 Return Nothing
             End Try
             Dim setup As RServCommon.RCallResult = run(p, "options(error=function() cat(""" & ErrorMarker & "\n"", file=stderr()))" & vbLf & _
+                                                          "options(encoding=""CP932"")" & vbLf & _
                                                           "library(RVAP, lib.loc=""" & serverCmd.Replace("\", "/") & """)")
             If Not setup.Succeeded Then
                 p.Kill()

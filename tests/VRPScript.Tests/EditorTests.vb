@@ -78,13 +78,13 @@ Public Class EditorTests
         m_folder.mergeNode("VAP")
         Using editor As New EditorSession(m_folder, True, "a.vdt", "b.vdt")
             editor.press(Keys.F5)
-            Assert.Equal(NodeFolder.Merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
+            Assert.Equal(NodeFolder.Merged, m_folder.lines("vdmNode1.result.vdt"))
             Assert.Contains("ノード1: 結果あり", editor.HostPrinted)
 
             editor.Form.TextBoxScript.Text = "result <- nosuchfunction(a)"
             editor.clickMenu("ToolStripMenuItemRun")
             Assert.Contains("could not find function ""nosuchfunction""", editor.Messages)
-            Assert.Equal(NodeFolder.Merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
+            Assert.Equal(NodeFolder.Merged, m_folder.lines("vdmNode1.result.vdt"))
         End Using
     End Sub
 
@@ -94,7 +94,7 @@ Public Class EditorTests
         m_folder.mergeNode("VAP")
         Using editor As New EditorSession(m_folder, False, "a.vdt", "b.vdt")
             editor.Form.ButtonRun.PerformClick()
-            Assert.Equal(NodeFolder.Merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
+            Assert.Equal(NodeFolder.Merged, m_folder.lines("vdmNode1.result.vdt"))
         End Using
     End Sub
 

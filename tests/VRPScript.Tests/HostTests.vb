@@ -21,7 +21,7 @@ Public Class HostTests
     Public Sub RunMergesTwoInputsThroughTheRServer()
         m_folder.mergeNode("VAP")
         Assert.Equal(0, m_folder.start("run", 1, "a.vdt", "b.vdt"))
-        Assert.Equal(NodeFolder.Merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
+        Assert.Equal(NodeFolder.Merged, m_folder.lines("vdmNode1.result.vdt"))
     End Sub
 
     <Fact>
@@ -29,7 +29,7 @@ Public Class HostTests
         m_folder.useRterm()
         m_folder.mergeNode("VAP")
         Assert.Equal(0, m_folder.start("run", 1, "a.vdt", "b.vdt"))
-        Assert.Equal(NodeFolder.Merged, File.ReadAllLines(m_folder.at("vdmNode1.result.vdt")))
+        Assert.Equal(NodeFolder.Merged, m_folder.lines("vdmNode1.result.vdt"))
     End Sub
 
     <Fact>
@@ -39,7 +39,7 @@ Public Class HostTests
         Assert.True(File.Exists(m_folder.at("vdmNode1.result.rdata")))
         m_folder.node(2, "input", "picked", "VAP", "picked <- input[input$x > 10, ]")
         Assert.Equal(0, m_folder.start("run", 2, "vdmNode1.result.vdt"))
-        Assert.Equal({NodeFolder.Merged(0), NodeFolder.Merged(2)}, File.ReadAllLines(m_folder.at("vdmNode2.picked.vdt")))
+        Assert.Equal({NodeFolder.Merged(0), NodeFolder.Merged(2)}, m_folder.lines("vdmNode2.picked.vdt"))
     End Sub
 
     <Fact>
@@ -67,8 +67,8 @@ Public Class HostTests
         m_folder.mergeNode("R")
         Assert.Equal(0, m_folder.start("export", 1, "a.vdt", "b.vdt"))
         Assert.Contains("Rスクリプトが(" & m_folder.at("vdmNode1.R") & ")にエクスポートされました", m_folder.Printed)
-        Dim script As String() = File.ReadAllLines(m_folder.at("vdmNode1.R"))
-        Assert.Equal({"a = read.vdt(""" & m_folder.at("a.vdt") & """)", "b = read.vdt(""" & m_folder.at("b.vdt") & """)", "result <- merge(a, b, by=""id"")"}, script.Skip(1))
+        Dim script As String() = m_folder.lines("vdmNode1.R")
+        Assert.Equal({"a = read.vdt(""" & m_folder.at("a.vdt") & """)", "b = read.vdt(""" & m_folder.at("b.vdt") & """)", "# id で結合", "result <- merge(a, b, by=""id"")", "names(result)[3] <- ""記号"""}, script.Skip(1))
     End Sub
 
     <Fact>

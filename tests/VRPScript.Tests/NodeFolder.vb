@@ -7,7 +7,7 @@
 Public Class NodeFolder
     Public ReadOnly Dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
     ''' <summary>The rows of a and b merged by id, as the merge node writes them.</summary>
-    Public Shared ReadOnly Merged As String() = {"id" & vbTab & "x" & vbTab & "y", "1" & vbTab & "10" & vbTab & "A", "2" & vbTab & "20" & vbTab & "B"}
+    Public Shared ReadOnly Merged As String() = {"id" & vbTab & "x" & vbTab & "記号", "1" & vbTab & "10" & vbTab & "A", "2" & vbTab & "20" & vbTab & "B"}
     ''' <summary>What the host printed in the last start.</summary>
     Public Printed As String
 
@@ -31,9 +31,14 @@ Public Class NodeFolder
         Return parameter.m_ifoPath
     End Function
 
-    ''' <summary>The merge node 1: a and b joined by id into result.</summary>
+    ''' <summary>The merge node 1: a and b joined by id into result, with Japanese text in its script.</summary>
     Public Function mergeNode(ByVal type As String) As String
-        Return node(1, "a,b", "result", type, "result <- merge(a, b, by=""id"")")
+        Return node(1, "a,b", "result", type, "# id で結合" & vbCrLf & "result <- merge(a, b, by=""id"")" & vbCrLf & "names(result)[3] <- ""記号""")
+    End Function
+
+    ''' <summary>The lines of a file that R or the plug-in wrote in the folder, in code page 932.</summary>
+    Public Function lines(ByVal name As String) As String()
+        Return File.ReadAllLines(at(name), Text.Encoding.GetEncoding(932))
     End Function
 
     ''' <summary>Starts the host stand-in on vdmNode&lt;key&gt;.ifo; returns its exit code.</summary>

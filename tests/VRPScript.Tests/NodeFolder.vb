@@ -57,6 +57,6 @@ Public Class NodeFolder
     ''' <summary>Makes the node run through Rterm.exe: the third line of the user file lists other add-ons only.</summary>
     Public Sub useRterm()
         Directory.CreateDirectory(at("SimultaneousRun"))
-        File.WriteAllLines(Path.Combine(at("SimultaneousRun"), "user." & Environment.UserName), {"user", "0", "Visual Analytics Platform"})
+        File.WriteAllLines(Path.Combine(at("SimultaneousRun"), "user." & Environment.UserName), {"user", "0", "Other Addon"})
     End Sub
 End Class

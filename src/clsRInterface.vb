@@ -443,10 +443,10 @@ eval(vap.expr)
         Return True
     End Function
     ''' <summary>
-    ''' Sends the command followed by the two sentinels, then reads stdout up to its marker and
-    ''' afterwards stderr up to its marker. Empty lines and prompt echoes starting with "&gt; " are
-    ''' dropped. The result is False if stdout ends before its marker or stderr shows the error
-    ''' marker, and in that case a traceback is requested.
+    ''' Sends the command followed by the two sentinels, then reads stdout up to its marker while
+    ''' stderr is gathered up to its marker, and prints stdout's lines first. Empty lines and prompt
+    ''' echoes starting with "&gt; " are dropped. The result is False if stdout ends before its
+    ''' marker or stderr shows the error marker, and in that case a traceback is requested.
     ''' </summary>
     Private Function putRCommand(ByVal cmd As String, ByVal silent As Boolean) As Boolean
         Dim ret As Boolean = True
@@ -457,6 +457,18 @@ eval(vap.expr)
         RProcess.StandardInput.WriteLine(commandStderr)
 
         RProcess.StandardInput.Flush()
+
+        ' stderr is gathered up to its marker while stdout is read, so R never waits on a full pipe.
+        Dim stderr As Task(Of StringReader) = Task.Run(Function()
+                Dim lines As New System.Text.StringBuilder
+                Dim line As String = RProcess.StandardError.ReadLine()
+                Do Until line Is Nothing
+                    lines.AppendLine(line)
+                    If line = commandEndMessage Then Exit Do
+                    line = RProcess.StandardError.ReadLine()
+                Loop
+                Return New StringReader(lines.ToString)
+            End Function)
 
         str = RProcess.StandardOutput.ReadLine()
         Do Until str Is Nothing Or str = commandEndMessage
@@ -472,7 +484,7 @@ eval(vap.expr)
             ret = False
         End If
 
-        str = RProcess.StandardError.ReadLine()
+        str = stderr.Result.ReadLine()
         Do Until str Is Nothing Or str = commandEndMessage
             ' This line comes from the error handler installed by startRProcess and is never
             ' printed.
@@ -483,7 +495,7 @@ eval(vap.expr)
                     m_msgPrinter.printMsg(str)
                 End If
             End If
-            str = RProcess.StandardError.ReadLine()
+            str = stderr.Result.ReadLine()
         Loop
 
 

@@ -85,8 +85,8 @@ Namespace VRPCore
         End Function
 
         ''' <summary>
-        ''' Sends the script and then a sentinel to each stream, and reads both streams up to it. The
-        ''' command is not echoed, so Result holds R's output only.
+        ''' Sends the script and then a sentinel to each stream, and reads both streams up to it at once,
+        ''' so R never waits on a full pipe. The command is not echoed, so Result holds R's output only.
         ''' </summary>
         Private Shared Function run(ByVal p As Process, ByVal script As String) As RServCommon.RCallResult
             Dim res As New RServCommon.RCallResult
@@ -94,7 +94,8 @@ Namespace VRPCore
             p.StandardInput.WriteLine("cat(""" & EndMarker & "\n"")")
             p.StandardInput.WriteLine("cat(""" & EndMarker & "\n"", file=stderr())")
             p.StandardInput.Flush()
-            res.Succeeded = readToMarker(p.StandardOutput, res.Result) And readToMarker(p.StandardError, res.Err)
+            Dim errRead As Task(Of Boolean) = Task.Run(Function() readToMarker(p.StandardError, res.Err))
+            res.Succeeded = readToMarker(p.StandardOutput, res.Result) And errRead.Result
             If res.Err.RemoveAll(Function(line) line = ErrorMarker) > 0 Then res.Succeeded = False
             Return res
         End Function

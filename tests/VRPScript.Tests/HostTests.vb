@@ -30,6 +30,12 @@ Public Class HostTests
         m_folder.mergeNode("VAP")
         Assert.Equal(0, m_folder.start("run", 1, "a.vdt", "b.vdt"))
         Assert.Equal(NodeFolder.Merged, m_folder.lines("vdmNode1.result.vdt"))
+
+        ' More messages than a pipe holds, before the end of the script's output.
+        m_folder.node(2, "a", "result", "VAP", "for (i in 1:200) message(strrep('x', 1000))" & vbCrLf & "result <- a")
+        Dim run As Task(Of Integer) = Task.Run(Function() m_folder.start("run", 2, "a.vdt"))
+        Assert.True(run.Wait(60000))
+        Assert.Equal(0, run.Result)
     End Sub
 
     <Fact>

@@ -387,7 +387,11 @@ ErrorHandler:
     Public Overrides Function stopRProcess() As Boolean
         Dim Rpath As String = getRPath()
 
-        RProcess.Kill()
+        ' R may have ended already (q() or a crash), or never started.
+        Try
+            RProcess.Kill()
+        Catch ex As InvalidOperationException
+        End Try
         Return True
     End Function
 	''' <summary>

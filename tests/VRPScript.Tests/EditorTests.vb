@@ -95,6 +95,11 @@ Public Class EditorTests
         Using editor As New EditorSession(m_folder, False, "a.vdt", "b.vdt")
             editor.Form.ButtonRun.PerformClick()
             Assert.Equal(NodeFolder.Merged, m_folder.lines("vdmNode1.result.vdt"))
+
+            editor.oneLine("q()")
+            editor.Form.ButtonRestart.PerformClick()
+            editor.oneLine("cat('R is back')")
+            Assert.Contains("R is back", editor.Messages)
         End Using
     End Sub
 

@@ -654,9 +654,9 @@ Public Class frmRScript
         Loop
 
         Dim r As Boolean = m_rInterface.execRCommand(cmd, False, False, True)
-        ' Records the form as executed whatever r is, which affects later cancel, save and
+        ' Records the form as executed only when R succeeded, which affects later cancel, save and
         ' showTable decisions.
-        m_executedParameter = form2parameter()
+        If r Then m_executedParameter = form2parameter()
 
         Return r
     End Function

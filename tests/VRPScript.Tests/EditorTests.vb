@@ -85,6 +85,10 @@ Public Class EditorTests
             editor.clickMenu("ToolStripMenuItemRun")
             Assert.Contains("could not find function ""nosuchfunction""", editor.Messages)
             Assert.Equal(NodeFolder.Merged, m_folder.lines("vdmNode1.result.vdt"))
+
+            ' The saved script did not make that result.
+            editor.press(Keys.Control Or Keys.S)
+            Assert.False(File.Exists(m_folder.at("vdmNode1.result.vdt")))
         End Using
     End Sub
 

@@ -69,6 +69,7 @@ Public Class RScript
         Dim msgPrinter As New clsPrintMsgRScriptForm(frm.RichTextBoxMessage, 200)
         m_rInterface.setMsgPrinter(msgPrinter)
         If Not frm.loadObject(m_vmsObj, m_rInterface, rParams, isVRP) Then
+            System.IO.File.Delete(editLock)
             Return False
         End If
         frm.TopMost = True

@@ -61,6 +61,16 @@ Public Class EditorTests
         Assert.Contains("result <- merge(a, b, by=""id"")", seen)
         Assert.Contains("R is running", seen)
         Assert.False(File.Exists(m_folder.at("vdmNode1.ifo.editing")))
+
+        Dim path As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", "")
+        Try
+            Assert.Equal(1, m_folder.start("edit", 1, "a.vdt", "b.vdt"))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", path)
+        End Try
+        Assert.Contains("Rの起動に失敗しました。", m_folder.Printed)
+        Assert.False(File.Exists(m_folder.at("vdmNode1.ifo.editing")))
     End Sub
 
     <Fact>

@@ -562,22 +562,22 @@ Public Class frmRScript
     End Sub
 
     ''' <summary>
-    ''' Reads the host's current input info first, then pushes the grid lists; the array read
-    ''' earlier is trimmed to the reported count and sent to R together with the grid names.
+    ''' Pushes the grid lists first, then reads this node's current input info from the host; the
+    ''' array is trimmed to the reported count and sent to R together with the grid names.
     ''' </summary>
     Private Sub loadData()
 
-        Dim dummy1 As Short = 0
+        Dim dummy1 As Short = m_vmsObj.getMyIconKey
         Dim dummy2 As Short = 0
         Dim dummy3 As String() = New String() {}
         Dim dummy4 As String = ""
-
-        m_vmsObj.getAddonCurrentInfo(dummy1, dummy2, dummy3, dummy4)
 
         'Rへデータを送る
         Dim inputRDataFrames As List(Of String) = getInputRDataFrames()
 
         If Not setIOInfo() Then Exit Sub
+
+        m_vmsObj.getAddonCurrentInfo(dummy1, dummy2, dummy3, dummy4)
 
         ' Example: if the host reports 2 entries, dummy3 keeps indexes 0 and 1; a count of 0
         ' leaves it empty.

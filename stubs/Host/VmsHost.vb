@@ -115,7 +115,9 @@ Public Class VmsHost
         Return m_inputs.Length
     End Function
 
+    ''' <summary>This host holds one node: another key leaves the arguments as they are.</summary>
     Public Sub getAddonCurrentInfo(ByVal iconKey As Short, ByRef nInput As Short, ByRef inputFiles() As String, ByRef ifoPath As String)
+        If iconKey <> getMyIconKey() Then Return
         nInput = CShort(m_inputs.Length)
         inputFiles = CType(m_inputs.Clone, String())
         ifoPath = m_ifo

@@ -96,8 +96,7 @@ Public Class RScript
     End Function
 
     Public Function show() As Boolean
-        run()
-        Return Nothing
+        Return run()
     End Function
     'シナリオの逐次実行関数
     Public Function run() As Boolean

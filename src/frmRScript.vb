@@ -971,6 +971,7 @@ Public Class frmRScript
 
         pi.Arguments = args
         Dim p As Process = Process.Start(pi)
+        p.BeginErrorReadLine()
 
     End Sub
 

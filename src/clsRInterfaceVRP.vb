@@ -221,7 +221,7 @@ eval(vap.expr)
     ''' Because the assign itself runs locally, vrp&lt;RID&gt; is found in vrpEnv; with RID 3 it
     ''' runs assign("vrp3",vrp3,envir=.GlobalEnv).
     ''' </summary>
-    Private Function assignGrovalEnvironment(ByVal RID As Integer, ByVal RObjects() As String) As Boolean
+    Private Function assignGlobalEnvironment(ByVal RID As Integer, ByVal RObjects() As String) As Boolean
         If Not makeResultList(RID, RObjects, True, True) Then
             Return False
         End If
@@ -433,7 +433,7 @@ eval(vap.expr)
         If local Then
             ' With local set, the objects live in vrpEnv, so the list is built there and copied to
             ' .GlobalEnv.
-            assignGrovalEnvironment(RID, RObjects)
+            assignGlobalEnvironment(RID, RObjects)
         Else
             makeResultList(RID, RObjects, True)
         End If

@@ -37,7 +37,7 @@ Partial Class frmRScript
         Me.ButtonRun = New System.Windows.Forms.Button()
         Me.RichTextBoxMessage = New System.Windows.Forms.RichTextBox()
         Me.TextBoxOneLine = New System.Windows.Forms.TextBox()
-        Me.ButtotOneLine = New System.Windows.Forms.Button()
+        Me.ButtonOneLine = New System.Windows.Forms.Button()
         Me.ButtonRestart = New System.Windows.Forms.Button()
         Me.ButtonLoad = New System.Windows.Forms.Button()
         Me.CheckBoxTopMost = New System.Windows.Forms.CheckBox()
@@ -144,16 +144,16 @@ Partial Class frmRScript
         Me.TextBoxOneLine.Size = New System.Drawing.Size(392, 20)
         Me.TextBoxOneLine.TabIndex = 0
         '
-        'ButtotOneLine
+        'ButtonOneLine
         '
-        Me.ButtotOneLine.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.ButtotOneLine.Font = New System.Drawing.Font("MS UI Gothic", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
-        Me.ButtotOneLine.Location = New System.Drawing.Point(408, 541)
-        Me.ButtotOneLine.Name = "ButtotOneLine"
-        Me.ButtotOneLine.Size = New System.Drawing.Size(74, 23)
-        Me.ButtotOneLine.TabIndex = 1
-        Me.ButtotOneLine.Text = "1行実行"
-        Me.ButtotOneLine.UseVisualStyleBackColor = True
+        Me.ButtonOneLine.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.ButtonOneLine.Font = New System.Drawing.Font("MS UI Gothic", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
+        Me.ButtonOneLine.Location = New System.Drawing.Point(408, 541)
+        Me.ButtonOneLine.Name = "ButtonOneLine"
+        Me.ButtonOneLine.Size = New System.Drawing.Size(74, 23)
+        Me.ButtonOneLine.TabIndex = 1
+        Me.ButtonOneLine.Text = "1行実行"
+        Me.ButtonOneLine.UseVisualStyleBackColor = True
         '
         'ButtonRestart
         '
@@ -499,7 +499,7 @@ Partial Class frmRScript
         Me.Controls.Add(Me.TableLayoutPanel1)
         Me.Controls.Add(Me.Label2)
         Me.Controls.Add(Me.ButtonRestart)
-        Me.Controls.Add(Me.ButtotOneLine)
+        Me.Controls.Add(Me.ButtonOneLine)
         Me.Controls.Add(Me.ButtonLoad)
         Me.Controls.Add(Me.TextBoxOneLine)
         Me.Controls.Add(Me.NumericUpDownNotNullFontSize)
@@ -531,7 +531,7 @@ Partial Class frmRScript
     Friend WithEvents ButtonSave As System.Windows.Forms.Button
     Friend WithEvents RichTextBoxMessage As System.Windows.Forms.RichTextBox
     Friend WithEvents TextBoxOneLine As System.Windows.Forms.TextBox
-    Friend WithEvents ButtotOneLine As System.Windows.Forms.Button
+    Friend WithEvents ButtonOneLine As System.Windows.Forms.Button
     Friend WithEvents ButtonRun As System.Windows.Forms.Button
     Friend WithEvents ButtonRestart As System.Windows.Forms.Button
     Friend WithEvents ButtonLoad As System.Windows.Forms.Button

@@ -421,7 +421,7 @@ Public Class frmRScript
     End Sub
 
     Private Sub ButtonRun_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonRun.Click
-        runAndSaveRedultVdt()
+        runAndSaveResultVdt()
     End Sub
 
     Private Sub ButtonOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonOK.Click
@@ -444,7 +444,7 @@ Public Class frmRScript
         m_rInterface.restartR(RichTextBoxMessage)
     End Sub
 
-    Private Sub ButtotOneLine_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtotOneLine.Click
+    Private Sub ButtonOneLine_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonOneLine.Click
         execOneLine()
     End Sub
 
@@ -453,7 +453,7 @@ Public Class frmRScript
     ''' load, and the whole script runs. Only on success is the old result forgotten, the new data
     ''' frames saved and the node marked as having a result.
     ''' </summary>
-    Private Sub runAndSaveRedultVdt()
+    Private Sub runAndSaveResultVdt()
         Dim iconKey As Short
         Dim dataTables As List(Of String) = getOutputRDataFrames()
         ' Output names and paths are taken before anything runs, so later grid edits do not change
@@ -597,7 +597,7 @@ Public Class frmRScript
     ''' Up and Down walk the history. Example with [a, b, c] and cursor 3: Up gives c (cursor 2), Up
     ''' gives b (1), Down gives c (2), and another Down clears the box while the cursor stays at 2.
     ''' </summary>
-    Private Sub TextBoxOneLine_KeyDown1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBoxOneLine.KeyDown
+    Private Sub TextBoxOneLine_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBoxOneLine.KeyDown
         Select Case e.KeyCode
             Case Keys.Enter
                 execOneLine()
@@ -755,7 +755,7 @@ Public Class frmRScript
         ElseIf e.KeyCode = Keys.F3 Then
             unCommentRegion()
         ElseIf e.KeyCode = Keys.F5 Then
-            runAndSaveRedultVdt()
+            runAndSaveResultVdt()
         ElseIf e.KeyCode = Keys.F12 Then
             OK()
         ElseIf (e.Modifiers And Keys.Control) = Keys.Control And e.KeyCode = Keys.Q Then
@@ -852,7 +852,7 @@ Public Class frmRScript
             Case "ToolStripMenuItemExecSelectedScript"
                 execSelectedScript()
             Case "ToolStripMenuItemRun"
-                runAndSaveRedultVdt()
+                runAndSaveResultVdt()
             Case "ToolStripMenuItemSave"
                 saveScript()
             Case "ToolStripMenuItemOK"

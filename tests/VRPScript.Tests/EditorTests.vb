@@ -143,7 +143,7 @@ Public Class EditorTests
             Dim box As TextBox = editor.Form.TextBoxOneLine
             editor.oneLine("cat('first')")
             box.Text = "cat('second')"
-            editor.Form.ButtotOneLine.PerformClick()
+            editor.Form.ButtonOneLine.PerformClick()
             Assert.Contains("first", editor.Messages)
             Assert.Contains("second", editor.Messages)
             Assert.Equal("", box.Text)

@@ -27,13 +27,13 @@ Partial Public Class NumericUpDownNotNull
     End Property
 
     '空欄になっていたら戻す
-    Private Sub NotNullAllowedNumericUpdown_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LostFocus
+    Private Sub NumericUpDownNotNull_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LostFocus
         '空欄にさせない
         Text = Value.ToString
     End Sub
 
     'resultの更新　snap, order
-    Private Sub NumericUpDownSampleSize_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.ValueChanged
+    Private Sub NumericUpDownNotNull_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.ValueChanged
         Dim countDigit As Integer              '小数点以下の桁数
         If AutoChangeIncrement Then
             'テキスト形式での取得による表示文字数の取得

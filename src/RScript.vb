@@ -237,11 +237,11 @@ Public Class RScript
             If files.Length < 1 Then
                 Return ""
             End If
-            Dim latestEper As DateTime = DateTime.MinValue
+            Dim latestWriteTime As DateTime = DateTime.MinValue
             For Each f As String In files
-                Dim eper As DateTime = File.GetLastWriteTime(f)
-                If eper > latestEper Then
-                    latestEper = eper
+                Dim writeTime As DateTime = File.GetLastWriteTime(f)
+                If writeTime > latestWriteTime Then
+                    latestWriteTime = writeTime
                     path = f
                 End If
             Next

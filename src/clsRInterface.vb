@@ -224,7 +224,7 @@ Public Class clsRInterfaceVAP
     Const HKEY_CURRENT_CONFIG As Integer = &H80000005
     Const HKEY_DYN_DATA As Integer = &H80000006
     Const KEY_QUERY_VALUE As Integer = &H1
-    Const HKEY_CURRENT_USE As Integer = &H2
+    Const KEY_SET_VALUE As Integer = &H2
     Const KEY_CREATE_SUB_KEY As Integer = &H4
     Const KEY_ENUMERATE_SUB_KEYS As Integer = &H8
     Const KEY_NOTIFY As Integer = &H10

@@ -123,13 +123,13 @@ vap.expr = parse(file=vap.fp)
 close(vap.fp)
 </RScript>.Value
         script = script.Replace(vbCr, vbCr & vbLf)
-        Dim ret1 As RServCommon.RCallResult = m_ru.execRCommand(script)
+        Dim parseResult As RServCommon.RCallResult = m_ru.execRCommand(script)
         ' A parse failure prints the R error lines between a header and a footer, then closes the
         ' connection.
-        If Not ret1.Succeeded Then
+        If Not parseResult.Succeeded Then
             m_msgPrinter.printMsg("スクリプトが正しくありません。実行に失敗しました。")
             m_msgPrinter.printMsg("=================エラーメッセージ=================")
-            For Each s As String In ret1.Err
+            For Each s As String In parseResult.Err
                 m_msgPrinter.printMsg(s)
             Next
             m_msgPrinter.printMsg("==================================================")
@@ -150,10 +150,10 @@ eval(vap.expr)
         script = script.Replace(vbCr, vbCr & vbLf)
         ' For a local command, vap.expr holds the local({...},vrpEnv) wrapper, so evaluation
         ' happens inside vrpEnv.
-        Dim ret2 As RServCommon.RCallResult = m_ru.execRCommand(script)
+        Dim evalResult As RServCommon.RCallResult = m_ru.execRCommand(script)
         ' silent only suppresses the echo; the success flag is returned either way.
-        If Not silent Then printCmdMessageToVAP(ret2, cmd)
-        Return ret2.Succeeded
+        If Not silent Then printCmdMessageToVAP(evalResult, cmd)
+        Return evalResult.Succeeded
 
     End Function
 
@@ -492,16 +492,16 @@ eval(vap.expr)
         Dim exp As String = "vdmNode" & iconkey.ToString & ".*.vdt"
         Dim wkdir As String = m_ru.getWorkDir()
         Dim files() As String = System.IO.Directory.GetFiles(wkdir, exp)
-        Dim rdata As String = ""
+        Dim realVdtPath As String = ""
         Dim success As Boolean
         For Each s As String In files
-            success = m_ru.safeGetRealVdtPath(s, rdata)
+            success = m_ru.safeGetRealVdtPath(s, realVdtPath)
             If success Then
                 Exit For
             End If
         Next
 
-        Dim vdts(0) As String : vdts(0) = rdata
+        Dim vdts(0) As String : vdts(0) = realVdtPath
         Dim RIDs(-1) As Integer
         Dim RObjects(-1) As String
         Dim isVdt(-1) As Boolean

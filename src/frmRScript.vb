@@ -567,9 +567,9 @@ Public Class frmRScript
     ''' </summary>
     Private Sub loadData()
 
-        Dim dummy1 As Short = m_vmsObj.getMyIconKey
-        Dim dummy2 As Short = 0
-        Dim dummy3 As String() = New String() {}
+        Dim myIconKey As Short = m_vmsObj.getMyIconKey
+        Dim nInputFile As Short = 0
+        Dim inputFiles As String() = New String() {}
         Dim dummy4 As String = ""
 
         'Rへデータを送る
@@ -577,12 +577,12 @@ Public Class frmRScript
 
         If Not setIOInfo() Then Exit Sub
 
-        m_vmsObj.getAddonCurrentInfo(dummy1, dummy2, dummy3, dummy4)
+        m_vmsObj.getAddonCurrentInfo(myIconKey, nInputFile, inputFiles, dummy4)
 
-        ' Example: if the host reports 2 entries, dummy3 keeps indexes 0 and 1; a count of 0
+        ' Example: if the host reports 2 entries, inputFiles keeps indexes 0 and 1; a count of 0
         ' leaves it empty.
-        ReDim Preserve dummy3(dummy2 - 1)
-        m_rInterface.loadData(inputRDataFrames.ToArray, dummy3)
+        ReDim Preserve inputFiles(nInputFile - 1)
+        m_rInterface.loadData(inputRDataFrames.ToArray, inputFiles)
 
     End Sub
 
@@ -778,11 +778,10 @@ Public Class frmRScript
 
         myIconKey = m_vmsObj.getMyIconKey
 
-        Dim dummy1 As Short = 0
-        Dim dummy2 As String() = New String() {}
+        Dim nInputFile As Short = 0
+        Dim inputFiles As String() = New String() {}
         Dim dummy3 As String = ""
         Dim prjFlow As Object
-        Dim dummy7 As Object
 
         m_vmsObj.setIOInfoS(inputRDataFrames.Count, inputRDataFrames.ToArray, False, _
             outputRDataFrames.Count, outputRDataFrames.ToArray, False)
@@ -795,18 +794,18 @@ Public Class frmRScript
         m_vmsObj.doAddonChangeOutput(myIconKey, outputRDataFrames.Count, outputRDataFrames.ToArray)
 
         ' When the host already has more real inputs than listed, I/O matching runs instead, and
-        ' dummy2 stays the empty array; any non-empty input list then fails the check below.
+        ' inputFiles stays the empty array; any non-empty input list then fails the check below.
         If m_vmsObj.getMyRealInputTableNum(myIconKey) > inputRDataFrames.Count Then
-            dummy7 = m_vmsObj.getVmsPrjFlow(myIconKey)
-            dummy7.mnuIconIOMatching()
+            prjFlow = m_vmsObj.getVmsPrjFlow(myIconKey)
+            prjFlow.mnuIconIOMatching()
         Else
-            m_vmsObj.getAddonCurrentInfo(myIconKey, dummy1, dummy2, dummy3)
+            m_vmsObj.getAddonCurrentInfo(myIconKey, nInputFile, inputFiles, dummy3)
         End If
 
-        ' The last expected entry must be present. Example: 3 input names need dummy2 of length at
-        ' least 3 with index 2 not Nothing.
+        ' The last expected entry must be present. Example: 3 input names need inputFiles of length
+        ' at least 3 with index 2 not Nothing.
         If inputRDataFrames.Count > 0 AndAlso _
-            (dummy2 Is Nothing OrElse dummy2.Length < inputRDataFrames.Count OrElse dummy2(inputRDataFrames.Count - 1) Is Nothing) Then
+            (inputFiles Is Nothing OrElse inputFiles.Length < inputRDataFrames.Count OrElse inputFiles(inputRDataFrames.Count - 1) Is Nothing) Then
             m_rInterface.printMsg("入力データの個数がマッチしません。")
             m_rInterface.printMsg("VAPのテーブルの読み込みに失敗しました。")
             Return False
@@ -897,7 +896,7 @@ Public Class frmRScript
         Dim caption As String
         Dim iconPath As String
         Dim tablePathes As String()
-        Dim captionBase As String
+        Dim quotedTablePaths As String
 
         'アイコン名変更の見かけ用対応(内部的な名前とビューアに表示したい名前が異なることがある)
         Dim inputDataNames As String
@@ -949,7 +948,7 @@ Public Class frmRScript
         caption = """" & m_vmsObj.getMyCaption(m_vmsObj.getMyIconKey, False).ToString & " --- データ&グラフビュー"""
         iconPath = """" & IO.Path.Combine(m_vmsObj.systemIcon.ToString, "display_data_viewer.ico") & """"
         ' Each path is wrapped in quotes and joined with a space, giving "p1" "p2".
-        captionBase = """" & Join(tablePathes, """ """) & """"
+        quotedTablePaths = """" & Join(tablePathes, """ """) & """"
 
         inputDataNames = ""
         nameRegex = New Regex("[.].*")
@@ -967,7 +966,7 @@ Public Class frmRScript
 
         ' Argument order: -t caption, -i icon followed by the quoted table paths, then -n names
         ' separated by spaces.
-        args = <arg>-t <%= caption %> -i <%= iconPath & " " %><%= captionBase %> -n <%= inputDataNames %></arg>.Value
+        args = <arg>-t <%= caption %> -i <%= iconPath & " " %><%= quotedTablePaths %> -n <%= inputDataNames %></arg>.Value
 
         pi.Arguments = args
         Dim p As Process = Process.Start(pi)
@@ -985,21 +984,21 @@ Public Class frmRScript
     ''' </summary>
     Private Function runParentIcons() As Boolean
         Dim iconKey As Short = m_vmsObj.getMyIconKey
-        Dim idx As Short
+        Dim nParent As Short
         Dim pikeys As Short() = New Short() {}
-        Dim pikey As Short
+        Dim i As Short
         Dim ret As Boolean
 
-        ret = m_vmsObj.getMyParentIconKey(iconKey, idx, pikeys)
+        ret = m_vmsObj.getMyParentIconKey(iconKey, nParent, pikeys)
         If Not ret Then
             m_rInterface.printMsg("親アイコンの情報の取得に失敗しました。")
             Return Nothing
         End If
 
-        ' idx is the number of valid entries in pikeys; only those entries are run.
-        If idx > 0 Then
-            For pikey = 0 To idx - 1
-                m_vmsObj.runIfNecessary(pikeys(pikey))
+        ' nParent is the number of valid entries in pikeys; only those entries are run.
+        If nParent > 0 Then
+            For i = 0 To nParent - 1
+                m_vmsObj.runIfNecessary(pikeys(i))
             Next
         End If
         TopMost = True

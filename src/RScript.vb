@@ -21,11 +21,8 @@ Public Class RScript
         '1. ifoのアップデート
         '   入力用...
         '   出力用...
-        Dim sInputType As String = ""      'モデル連結用入力(空)
-        Dim sOutputType As String = ""     'モデル連結用出力(空)
         Dim InputTable As String() = {}    'インプットオブジェクトテーブル
         Dim OutputTable As String() = {}   '出力オブジェクトテーブル
-        Dim changeParamFlag As Boolean = False       'コンポジション内呼び出しでは呼び出し元の変更を許さない場合 false
 
         'set param
         Dim myinfoFullPath As String = getPreIfoPath(vmsObj)

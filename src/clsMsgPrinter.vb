@@ -29,7 +29,7 @@ Public Class clsPrintMsgRScriptForm
     Inherits clsMsgPrinter
 
     Dim m_textbox As RichTextBox
-    Dim m_maxprint            '表示する最大行数
+    Dim m_maxprint As Integer '表示する最大行数
 
     Public Sub New(ByRef textbox As RichTextBox, ByVal maxPrint As Integer)
         m_textbox = textbox
@@ -43,7 +43,7 @@ Public Class clsPrintMsgRScriptForm
 
         nrow = m_textbox.Lines.Length
         If nrow > m_maxprint Then
-            m_textbox.Select(0, m_textbox.GetFirstCharIndexFromLine(CInt(nrow - m_maxprint)))
+            m_textbox.Select(0, m_textbox.GetFirstCharIndexFromLine(nrow - m_maxprint))
             m_textbox.SelectedText = ""
         End If
         m_textbox.Select(m_textbox.Text.Length, 0)

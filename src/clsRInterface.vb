@@ -385,8 +385,6 @@ ErrorHandler:
     ''' Kills the process outright, so nothing is saved and R gets no chance to clean up.
     ''' </summary>
     Public Overrides Function stopRProcess() As Boolean
-        Dim Rpath As String = getRPath()
-
         ' R may have ended already (q() or a crash), or never started.
         Try
             RProcess.Kill()

@@ -128,8 +128,8 @@ Public Class clsRScriptParameter
         For Each f As String In oldConverted
             IO.File.Delete(IO.Path.Combine(dirname, f))
         Next
-        Dim inputTString As String = Join(m_inputTable.ToArray, ",")
-        Dim outputTString As String = Join(m_outputTable.ToArray, ",")
+        Dim inputTString As String = Join(m_inputTable, ",")
+        Dim outputTString As String = Join(m_outputTable, ",")
         Dim writer As New IO.StreamWriter(m_ifoPath, False, System.Text.Encoding.GetEncoding(932))
         ' The script's CRLFs are first turned into LF, so the final LF-to-CRLF replace gives
         ' uniform CRLF line endings without doubled CRs.

@@ -507,9 +507,6 @@ Public Class frmRScript
         saveScript()
 
         myIconKey = m_vmsObj.getMyIconKey
-        Dim dummy1 As Short = 0
-        Dim dummy2 As String() = New String() {}
-        Dim dummy3 As String = ""
         Dim prjFlow As Object
         ' With no inputs, the change goes through the project flow object instead of the host
         ' object.
@@ -786,7 +783,7 @@ Public Class frmRScript
         m_vmsObj.setIOInfoS(inputRDataFrames.Count, inputRDataFrames.ToArray, False, _
             outputRDataFrames.Count, outputRDataFrames.ToArray, False)
         If inputRDataFrames.Count > 0 Then
-            m_vmsObj.doAddonChangeInput(myIconKey, CType(inputRDataFrames.Count, Short), inputRDataFrames.ToArray)
+            m_vmsObj.doAddonChangeInput(myIconKey, inputRDataFrames.Count, inputRDataFrames.ToArray)
         Else
             prjFlow = m_vmsObj.getVmsPrjFlow(myIconKey)
             prjFlow.doAddonChangeInput(myIconKey, inputRDataFrames.Count, inputRDataFrames.ToArray)
@@ -1027,8 +1024,6 @@ Public Class frmRScript
     ''' name lists are split on "," when the node file is read.
     ''' </summary>
     Private Sub DataGridViewOutput_CellValidating(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellValidatingEventArgs) Handles DataGridViewOutput.CellValidating
-        Dim r As Integer = e.RowIndex
-
         Dim postValue As String = CStr(e.FormattedValue)
 
         Dim invalidChars() As Char = System.IO.Path.GetInvalidFileNameChars
@@ -1052,9 +1047,7 @@ Public Class frmRScript
     ''' </summary>
     Private Sub DataGridViewInput_CellValidating(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellValidatingEventArgs) Handles DataGridViewInput.CellValidating
 
-        Dim r As Integer = e.RowIndex
         Dim postValue As String = CStr(e.FormattedValue)
-        Dim invalidChars() As Char = System.IO.Path.GetInvalidFileNameChars
 
         If postValue.IndexOf(",") >= 0 Then
             MsgBox("入力データ名に「,(カンマ)」は使用できません。入力データ名を変更してください。", MsgBoxStyle.MsgBoxSetForeground, "Rスクリプト")
